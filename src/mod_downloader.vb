@@ -1,5 +1,5 @@
 Module mod_downloader
-    Public Function DownloadSingleFile(ByVal ftpAddress As String, ByVal ftpUser As String, ByVal ftpPassword As String, ByVal fileToDownload As String, ByVal downloadTargetFolder As String, ByVal deleteAfterDownload As Boolean, ByVal ExceptionInfo As Exception) As Boolean
+    Public Function DownloadSingleFile(ByVal ftpAddress As String, ByVal ftpUser As String, ByVal ftpPassword As String, ByVal fileToDownload As String, ByVal downloadTargetFolder As String, ByVal deleteAfterDownload As Boolean, ByRef ExceptionInfo As Exception) As Boolean
         Dim resultBool As Boolean = False
         Try
             Dim sourceFile As String
@@ -29,8 +29,8 @@ Module mod_downloader
                 Dim response As System.Net.FtpWebResponse = DirectCast(request.GetResponse, System.Net.FtpWebResponse)
                 response.Close()
                 request = Nothing
-                resultBool = True
             End If
+            resultBool = True
         Catch ex As Exception
             ExceptionInfo = ex
         End Try
